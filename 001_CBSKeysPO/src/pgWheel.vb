@@ -1,0 +1,48 @@
+Imports System.Threading
+
+Public Class pgWheel
+
+    Private Thread1 As Threading.Thread
+
+    Public Sub ShowWaitScreen(ByVal strMessage As String)
+        Try
+            Thread1 = New Threading.Thread(AddressOf MakeItHappen)
+            ' The message reaches the form through the thread name.
+            Thread1.Name = strMessage
+            Thread1.Start()
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+    Private Sub MakeItHappen(ByVal strMsg As String)
+        Dim f As New frmWait
+        Try
+            f.StartPosition = FormStartPosition.CenterScreen
+            f.SetMessage(Threading.Thread.CurrentThread.Name)
+            ' Blocks this thread until the form closes or the thread aborts.
+            f.ShowDialog()
+        Catch ex As Exception
+
+        Finally
+            Try
+                If Not f Is Nothing Then
+                    f.Dispose()
+                    f = Nothing
+                End If
+            Catch ex As Exception
+
+            End Try
+        End Try
+    End Sub
+
+    Public Sub CloseWaitScreen()
+        Try
+            ' Aborting still runs MakeItHappen's Finally, which disposes the form.
+            Thread1.Abort(Nothing)
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
+End Class
