@@ -9,7 +9,7 @@ Partial Public Class ReconciliationForm
     Friend WithEvents ServerTextBox As System.Windows.Forms.TextBox
     Friend WithEvents PasswordTextBox As System.Windows.Forms.TextBox
 
-    Private pgWheel As pgWheel
+    Private pgWheel As New pgWheel
     Dim start_Time As String
     Dim tStamp As String
     Dim tnscix As Integer
@@ -19,6 +19,12 @@ Partial Public Class ReconciliationForm
 
         start_Time = Now.ToString("dd/MM/yyy HH:mm")
         tStamp = Now.ToString("ddMMyyHHmm")
+        cnVals = "Data Source=" + ServerTextBox.Text + ";Initial Catalog=POST;User ID=sa;Password=" + PasswordTextBox.Text
+        ' The office the reports are made for.
+        poCode = "'" & FetchValue("select pocode from dcl.default_po_name") & "'"
+        poPin = FetchValue("select popin from dcl.default_po_name")
+        tponame = FetchValue("select poname from dcl.default_po_name")
+        param1.Text = tponame
 
         ' These checks only ever set a flag to 1. As class fields, the flags stay 1 on a later
         ' click unless the MDE branch resets them.
@@ -34,7 +40,6 @@ Partial Public Class ReconciliationForm
 
         GenLiveListVals()
 
-        cnVals = "Data Source=" + ServerTextBox.Text + ";Initial Catalog=POST;User ID=sa;Password=" + PasswordTextBox.Text
 
         Dim con2 As SqlConnection
         con2 = Nothing

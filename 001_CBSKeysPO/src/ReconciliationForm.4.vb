@@ -43,9 +43,9 @@ Partial Public Class ReconciliationForm
             Dim aclTable As New PdfPTable(5)
             aclTable.TotalWidth = 450
             aclTable.LockedWidth = True
-            Dim pColumnFont2 As New Font(iTextSharp.text.Font.FontFamily.HELVETICA, 8, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
-            Dim pColumnFont As New Font(iTextSharp.text.Font.FontFamily.HELVETICA, 8, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
-            Dim pColumnFont1 As New Font(iTextSharp.text.Font.FontFamily.HELVETICA, 8, iTextSharp.text.Font.BOLD, BaseColor.BLACK)
+            Dim pColumnFont2 As New Font(iTextSharp.text.Font.HELVETICA, 8, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
+            Dim pColumnFont As New Font(iTextSharp.text.Font.HELVETICA, 8, iTextSharp.text.Font.NORMAL, BaseColor.BLACK)
+            Dim pColumnFont1 As New Font(iTextSharp.text.Font.HELVETICA, 8, iTextSharp.text.Font.BOLD, BaseColor.BLACK)
             Dim aclWidths() As Single = {1, 1, 1, 3, 2}
             aclTable.SetWidths(aclWidths)
             aclTable.SpacingBefore = 5
@@ -96,7 +96,7 @@ Partial Public Class ReconciliationForm
             ptable1.AddCell(pCell1)
             ' The relative path resolves against the process's current directory. This runs before
             ' any Try, so a missing image ends the method here.
-            Dim logo As Image = Image.GetInstance("2008_2.jpg")
+            Dim logo As Image = Image.GetInstance(Path.GetFullPath("2008_2.jpg"))
             logo.ScaleToFit(43, 23)
 
             pCell1 = New PdfPCell()

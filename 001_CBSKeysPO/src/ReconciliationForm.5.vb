@@ -19,6 +19,25 @@ Partial Class ReconciliationForm
     Private tcurdate As String
 
     ''' <summary>
+    ''' Sets the dates the reports are made for: the last working day before today (Sunday is no
+    ''' working day) and the SQL values spliced into the statements from it.
+    ''' </summary>
+    Private Sub ReconciliationForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Dim inv As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+        Dim lastWDay As Date = Today.AddDays(-1)
+        If lastWDay.DayOfWeek = DayOfWeek.Sunday Then lastWDay = lastWDay.AddDays(-1)
+        Dim nextWDay As Date = lastWDay.AddDays(1)
+        If nextWDay.DayOfWeek = DayOfWeek.Sunday Then nextWDay = nextWDay.AddDays(1)
+        curdate = lastWDay.ToString("dd/MM/yyyy", inv)
+        param3.Text = "Last working day: " & curdate
+        nxtWDay = "'" & nextWDay.ToString("MM/dd/yyyy", inv) & "'"
+        nxDay = nextWDay.Day.ToString
+        monthEnd = "'" & New Date(lastWDay.Year, lastWDay.Month, Date.DaysInMonth(lastWDay.Year, lastWDay.Month)).ToString("MM/dd/yyyy", inv) & "'"
+        Dim finYear As Integer = If(lastWDay.Month < 4, lastWDay.Year - 1, lastWDay.Year)
+        tdsYear = "finyear = '" & finYear & "-" & (finYear + 1) & "'"
+    End Sub
+
+    ''' <summary>
     ''' Writes one encrypted header line, then one encrypted line per row of dp. Any earlier file
     ''' with the same name is overwritten.
     ''' </summary>
