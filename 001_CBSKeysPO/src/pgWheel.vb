@@ -16,8 +16,11 @@ Public Class pgWheel
     End Sub
 
     Private Sub MakeItHappen(ByVal strMsg As String)
-        Dim f As New frmWait
+        Dim f As frmWait = Nothing
         Try
+            ' Created inside the Try: an abort that lands while the form loads its images
+            ' reaches this thread's handlers, not the process.
+            f = New frmWait
             f.StartPosition = FormStartPosition.CenterScreen
             f.SetMessage(Threading.Thread.CurrentThread.Name)
             ' Blocks this thread until the form closes or the thread aborts.
