@@ -27,7 +27,7 @@ Public Class Session
         Dim csb As New MySqlConnectionStringBuilder With {
             .Server = socket, .ConnectionProtocol = MySqlConnectionProtocol.UnixSocket, .UserID = "root",
             .Database = db, .AllowUserVariables = True, .TreatTinyAsBoolean = False,
-            .DefaultCommandTimeout = 0, .CharacterSet = "utf8mb4"}
+            .DefaultCommandTimeout = 0, .CharacterSet = "utf8mb4", .Pooling = False}
         cn = New MySqlConnection(csb.ConnectionString)
         cn.Open()
         tr = New Translator(db.ToLowerInvariant)

@@ -4,7 +4,7 @@
 #   SQLSTUB_PASSWORD  the password that user sa must give (default Sanchay@123)
 #   SQLSTUB_PORT      the port the front end listens on (default 1433)
 #   SQLSTUB_DIR       where MariaDB keeps its data, socket and log (default /tmp/sqlserver-stub)
-# "start.sh stop" stops both.
+# "start.sh stop" stops both; "start.sh load FILE..." runs T-SQL scripts (batches split by GO).
 set -e
 here=$(cd "$(dirname "$0")" && pwd)
 dir=${SQLSTUB_DIR:-/tmp/sqlserver-stub}
@@ -17,6 +17,11 @@ if [ "$1" = stop ]; then
   [ -f "$dir/mysqld.pid" ] && kill "$(cat "$dir/mysqld.pid")" 2>/dev/null || true
   rm -f "$dir/front.pid"
   exit 0
+fi
+
+if [ "$1" = load ]; then
+  shift
+  exec dotnet "$here/bin/sqlserver.dll" --socket "$sock" --load "$@"
 fi
 
 mkdir -p "$dir"
