@@ -36,7 +36,7 @@ Partial Public Class ReconciliationForm
         ' does not hit an existing table.
         Churn.ExecQry("IF  EXISTS (SELECT * FROM sysobjects WHERE id = OBJECT_ID(N'post.[dbo].[iytemp]') AND type in (N'U')) drop table [dbo].[iytemp]", "ReconTable", "(4)", 0)
 
-        If (Churn.FetchValue("SELECT count(*) FROM sysobjects WHERE id = OBJECT_ID(N'[post.dbo].[IY]') AND type in (N'U')") = 0) Then
+        If (Churn.FetchValue("SELECT count(*) FROM sysobjects WHERE id = OBJECT_ID(N'post.[dbo].[IY]') AND type in (N'U')") = 0) Then
             ' IY has typed columns (float, datetime, char(1)), while iytemp is all varchar. SQL
             ' Server converts the values when rows are copied from iytemp into IY, not during the
             ' bulk load.

@@ -3,6 +3,8 @@ Imports System.Threading
 Public Class pgWheel
 
     Private Thread1 As Threading.Thread
+    ' The form the wait thread shows.
+    Private f As frmWait
 
     Public Sub ShowWaitScreen(ByVal strMessage As String)
         Try
@@ -16,7 +18,6 @@ Public Class pgWheel
     End Sub
 
     Private Sub MakeItHappen(ByVal strMsg As String)
-        Dim f As frmWait = Nothing
         Try
             ' Created inside the Try: an abort that lands while the form loads its images
             ' reaches this thread's handlers, not the process.
@@ -41,8 +42,15 @@ Public Class pgWheel
 
     Public Sub CloseWaitScreen()
         Try
-            ' Aborting still runs MakeItHappen's Finally, which disposes the form.
-            Thread1.Abort(Nothing)
+            ' Closing the form lets ShowDialog end as it should, which Mono needs to enable the
+            ' other windows again. A thread whose form has no window yet is aborted.
+            If Not f Is Nothing AndAlso f.IsHandleCreated Then
+                f.Invoke(New MethodInvoker(AddressOf f.Close))
+                Thread1.Join()
+            Else
+                ' Aborting still runs MakeItHappen's Finally, which disposes the form.
+                Thread1.Abort(Nothing)
+            End If
         Catch ex As Exception
 
         End Try

@@ -270,7 +270,9 @@ Public Module Sql
                 Return Not (first.IsWord("alter") AndAlso nxt IsNot Nothing AndAlso nxt.IsWord("column"))
             Case "drop"
                 Return Not first.IsWord("alter")
-            Case "insert", "update", "delete", "create", "truncate", "if", "else", "declare", "exec", "execute", "bulk", "use"
+            Case "insert"
+                Return Not prev.IsWord("bulk")
+            Case "update", "delete", "create", "truncate", "if", "else", "declare", "exec", "execute", "bulk", "use"
                 Return True
         End Select
         Return False
