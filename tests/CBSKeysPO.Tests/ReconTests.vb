@@ -33,11 +33,55 @@ Public Class ReconTests
     Public Sub ReconcileWritesTheDifferencesAndTheMigrationTables()
         Db.LoadSample()
         Using run As New ProgramRun
-            Assert.Equal({"CBS Migration Keys - DMCC"}, Reconcile(run, "load35.txt").Select(Function(t) t.Trim).ToArray)
+            ' "Finished comparison!" and nothing else.
+            Assert.Equal({"CBS Migration Keys - DMCC"}, Reconcile(run, "load35.txt").ToArray)
             Assert.Equal("", run.ExecLog)
-            Dim csv As String = File.ReadAllText(Path.Combine(run.Dir, "DMCC_Recon_2_9_09012015.csv"))
-            Console.WriteLine(csv)
-            Console.WriteLine(File.ReadAllText(Path.Combine(run.Dir, "DMCC_Recon_2_9_09012015_Summary.csv")))
+            Dim summary As String() = File.ReadAllLines(Path.Combine(run.Dir, "DMCC_Recon_2_9_09012015_Summary.csv"))
+            For Each line As String In {"Accounts exist in Finacle Data  but not in Sanchay Post / MDE |1", "Balances|1", "Signature|1",
+                                        "Unpaid Interest|1", "Name of Depositor|1", "Open Date|0", "RD Loan A/c  not Migrated in Finacle|1"}
+                Assert.Contains(line, summary)
+            Next
+            Dim csv As String() = File.ReadAllLines(Path.Combine(run.Dir, "DMCC_Recon_2_9_09012015.csv"))
+            Dim balances As Integer = Array.IndexOf(csv, "---------Balances-------------")
+            Assert.Equal({"Sl.No.|scheme|acctno|sp_balance|Fin_balance|remarks|", "1|SB |1003|1200.0000|1300|Sanchaypost|"}, csv.Skip(balances + 1).Take(2).ToArray)
+            Assert.Equal({"01|SB|1999|E", "03|SB |1003|E", "04|RD |2001|E", "05|SCS|4001|E"},
+                         Db.Rows("select r_rule, scheme, acctno, ele_man from migration_disc where r_rule in ('01','03','04','05') order by r_rule").ToArray)
+            Assert.Equal("3|3", Db.Rows("select iy_count, sp_count from migration_summary where m_type = 1 and scheme = 'SB'")(0))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ThirtyFourFieldReportTakesTheChannelFromItsSchemeField()
+        Db.LoadSample()
+        Using run As New ProgramRun
+            Assert.Equal({"CBS Migration Keys - DMCC"}, Reconcile(run, "load34.txt").ToArray)
+            Assert.Equal({"1001|E|SB|"}, Db.Rows("select sp, man_el, scheme_i, cif_id from iy").ToArray)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub KeepingADiscontinueFileRunsTheAlternateComparison()
+        Db.LoadSample()
+        Using run As New ProgramRun
+            Assert.Equal({"CBS Migration Keys - DMCC"}, Reconcile(run, "disc35.txt").ToArray)
+            ' "Already Load Discontinue File is available ...": No keeps it.
+            Assert.Equal({"CBS Migration Keys - DMCC"}, Again(run, "load35.txt", "Tab space").ToArray)
+            Assert.Equal("", run.ExecLog)
+            ' Scheme codes of that path come from the FAC suffix (0155 is C1).
+            Assert.Equal({"C1|1101", "SB|1999"}, Db.Rows("select scheme_i, sp from iy where sp in ('1101','1999') order by sp").ToArray)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub WithoutControlReportsThereIsNothingToReconcile()
+        Db.LoadSample("CREATE TABLE dbo.DP (Acctno varchar(10) NULL)")
+        Using run As New ProgramRun
+            run.Login()
+            run.ClickComp()
+            ' "First import the DMCC file ...": no file dialog, no report.
+            Assert.StartsWith("CBS Migration Keys - DMCC", run.NextWindow())
+            run.Answer("Return")
+            Assert.Null(run.FileEnding("DMCC_Recon_2_9_09012015.csv"))
         End Using
     End Sub
 End Class
