@@ -17,8 +17,7 @@ Public Class ReconTests
             run.Answer(a.Split(" "c))
         Next
         Assert.Equal("Load report", run.NextWindow())
-        run.TypeInto(If(loadReport Is Nothing, "", Path.Combine(Db.Root, "tests/data", loadReport)))
-        If loadReport Is Nothing Then run.Answer("Escape")
+        run.TypeInto(Path.Combine(Db.Root, "tests/data", loadReport))
         Dim titles As New List(Of String)
         Dim t As String = run.NextWindow(60)
         While t IsNot Nothing
