@@ -71,7 +71,7 @@ Public Class Writer
         End Using
 
         '--Write summary--
-        fName = fName.Replace(".csv", "_Summary.csv")
+        fName = Path.ChangeExtension(fName, Nothing) & "_Summary" & Path.GetExtension(fName)
         ' The summary name comes from the report name, for example "run.csv" becomes
         ' "run_Summary.csv".
         Using kfile As New StreamWriter(File.Open(fName, fMode))

@@ -21,6 +21,12 @@ Public Class WriterTests
             Using r As SqlDataReader = Reader(cn, "select 'y' as a, 2 as b")
                 w.WriteCSV(r, FileMode.Append, "Signature", fname)
             End Using
+            ' A report not named .csv keeps its lines beside its own summary file.
+            Using r As SqlDataReader = Reader(cn, "select 'x' as a where 1 = 0")
+                w.WriteCSV(r, FileMode.Create, "Balances", Path.Combine(dir, "run.txt"))
+            End Using
+            Assert.Equal("---------Balances-------------", File.ReadLines(Path.Combine(dir, "run.txt")).First)
+            Assert.Equal({"Balances|0"}, File.ReadAllLines(Path.Combine(dir, "run_Summary.txt")))
         End Using
         w.insertCom("End", fname)
         Assert.Equal({"---------Summary - Sanchay Post-------------", "Sl.No.|a|", "1|x|", "------------End of DataSet-------------", "",
