@@ -194,13 +194,13 @@ Partial Public Class ReconciliationForm
         ' number is the prefix plus the trimmed suffix.
         ExecQry("insert into dp (scheme_d,acctno,cc_d,man_ed,opendt_d)select 'KVP',SLNO,RTRIM(PREFIX)+RTRIM(CAST(SUFFIX AS CHAR)),'E',transdate from dcl.kvp_gardfile where remarks " & _
           "not like 'TRANSFFERED%' and remarks not like 'TRANSFERRED%' and remarks not like 'DISCHARGED%' and remarks not like 'CANCELLED' and status <> 'X' and keydate <= '11/30/2011' and slno  " & _
-          "in (select slno from dcl.kvp_binder where remarks like 'Purchased%' or remarks like 'xfr-in%' or remarks like 'xfrd as security%' or remarks like 'unpledged%' or remarks " & _
-         "like 'xfrdassecurity%' and transdate <= '11/30/2011')" & vbTab & "order by slno", "Live Accounts", "KVP", 10000)
+          "in (select slno from dcl.kvp_binder where (remarks like 'Purchased%' or remarks like 'xfr-in%' or remarks like 'xfrd as security%' or remarks like 'unpledged%' or remarks " & _
+         "like 'xfrdassecurity%') and transdate <= '11/30/2011')" & vbTab & "order by slno", "Live Accounts", "KVP", 10000)
 
         ExecQry("insert into dp (scheme_d,acctno,cc_d,man_ed)select 'KVN',SLNO,RTRIM(PREFIX)+RTRIM(CAST(SUFFIX AS CHAR)),'E' from dcl.kvp_gardfile where remarks " & _
          "not like 'TRANSFFERED%' and remarks not like 'TRANSFERRED%' and remarks not like 'DISCHARGED%' and remarks not like 'CANCELLED' and status <> 'X' and keydate >= '11/18/2014' and slno  " & _
-         "in (select slno from dcl.kvp_binder where remarks like 'Purchased%' or remarks like 'xfr-in%' or remarks like 'xfrd as security%' or remarks like 'unpledged%' or remarks " & _
-        "like 'xfrdassecurity%' and transdate >= '11/18/2014')" & vbTab & "order by slno", "Live Accounts", "KVN", 10000)
+         "in (select slno from dcl.kvp_binder where (remarks like 'Purchased%' or remarks like 'xfr-in%' or remarks like 'xfrd as security%' or remarks like 'unpledged%' or remarks " & _
+        "like 'xfrdassecurity%') and transdate >= '11/18/2014')" & vbTab & "order by slno", "Live Accounts", "KVN", 10000)
 
 
         ExecQry("insert into dp (scheme_d,acctno,cc_d,man_ed)select 'NS8',SLNO,RTRIM(PREFIX)+RTRIM(CAST(SUFFIX AS CHAR)),'E' from dcl.nsc_gardfile where remarks " & _

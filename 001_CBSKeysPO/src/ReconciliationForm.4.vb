@@ -94,9 +94,9 @@ Partial Public Class ReconciliationForm
             pCell1.HorizontalAlignment = Element.ALIGN_LEFT
             pCell1.Border = Rectangle.NO_BORDER
             ptable1.AddCell(pCell1)
-            ' The relative path resolves against the process's current directory. This runs before
-            ' any Try, so a missing image ends the method here.
-            Dim logo As Image = Image.GetInstance(Path.GetFullPath("2008_2.jpg"))
+            ' The logo lies beside the program. This runs before any Try, so a missing image ends
+            ' the method here.
+            Dim logo As Image = Image.GetInstance(Path.Combine(Application.StartupPath, "2008_2.jpg"))
             logo.ScaleToFit(43, 23)
 
             pCell1 = New PdfPCell()
@@ -685,7 +685,6 @@ Partial Public Class ReconciliationForm
 
                     End While
                 End Using
-                .Add(aclTable3)
                 ' LiveTotalAccounts now holds the account counts of every non-certificate scheme
                 ' from the total summary plus one per certificate row of the four certificate
                 ' schemes.
@@ -739,19 +738,19 @@ Partial Public Class ReconciliationForm
 
                 strPhrase = ""
                 Try
-                    ' No man_ed filter is applied, so every DP row is listed. RD and PPF linked
+                    ' Only the Sanchay Post rows (man_ed 'E') are listed. RD and PPF linked
                     ' accounts add loan rows showing unpdint_d as stored, not negated as in the
                     ' summary. The account column is the number alone when cc_d is '', otherwise
                     ' the number, " - " and cc_d, so 1234 with "A1" reads "1234 - A1". ORDER BY
                     ' works on that varchar alias, so account numbers sort as text, "10" before
                     ' "9".
-                    strPhrase = " select scheme_d,cast(acctno as varchar)++case cc_d when '' then '' else ' - '+cc_d end as acctno,balance_d from (select Acctno,CC_D,case when Scheme_D = 'SBD' then 'SB' else scheme_d end as scheme_d ,BO_D,Balance_D,UnpdInt_D,OpenDt_D,Name_D,Addrs_D,Pin_D,PAN_D,JC_D,Mode_D,Hold_D,Sign_D,NomNo_D,Status_D,Pledge_D,ChqBk_D,UnChq_D,Discont_D,Dflt_D,SIAc_D,Hist_D,AgentID_D,LinkAc_D,DLT_D,DupCert_D,TDS_D,NomCnt_D,StChq_D,ACTYPE_D,Minor_D,Man_ED from DP)  A union "
+                    strPhrase = " select scheme_d,cast(acctno as varchar)++case cc_d when '' then '' else ' - '+cc_d end as acctno,balance_d from (select Acctno,CC_D,case when Scheme_D = 'SBD' then 'SB' else scheme_d end as scheme_d ,BO_D,Balance_D,UnpdInt_D,OpenDt_D,Name_D,Addrs_D,Pin_D,PAN_D,JC_D,Mode_D,Hold_D,Sign_D,NomNo_D,Status_D,Pledge_D,ChqBk_D,UnChq_D,Discont_D,Dflt_D,SIAc_D,Hist_D,AgentID_D,LinkAc_D,DLT_D,DupCert_D,TDS_D,NomCnt_D,StChq_D,ACTYPE_D,Minor_D,Man_ED from DP)  A where man_ed = 'E' union "
                     strPhrase &= " select 'RD LOAN',cast(acctno as varchar)++case cc_d when '' then '' else ' - '+cc_d end as acctno,unpdint_d from " & _
-                                 " dp  where scheme_d='RD' and linkac_d is not null" & _
+                                 " dp  where scheme_d='RD' and linkac_d is not null and man_ed = 'E'" & _
                                  " union" & _
                                  " select 'PPF LOAN',cast(acctno as varchar)++case cc_d" & _
                                  " when '' then ''  else ' - '+cc_d end as acctno,unpdint_d" & _
-                                 " from dp where scheme_d='PPF' and linkac_d is not null order by scheme_d,acctno"
+                                 " from dp where scheme_d='PPF' and linkac_d is not null and man_ed = 'E' order by scheme_d,acctno"
                     Using rdrKyc As SqlClient.SqlDataReader = Churn.GetDr(strPhrase)
                         Dim srnKyc As Int64 = 1
                         Dim srnKyc2 As Int64 = 1
@@ -854,6 +853,15 @@ Partial Public Class ReconciliationForm
                 ptable1.AddCell(pCell1)
                 'End page header here
                 .Add(ptable1)
+                ' A new table is needed because the Sanchay Post list table may already be in the
+                ' document or hold the headers of an unused page.
+                aclTable = New PdfPTable(5)
+                aclTable.TotalWidth = 450
+                aclTable.LockedWidth = True
+                aclTable.SetWidths(aclWidths)
+                aclTable.SpacingBefore = 5
+                aclTable.SpacingAfter = 5
+                aclTable.HorizontalAlignment = PdfPCell.ALIGN_MIDDLE
                 pCell = New PdfPCell(New Phrase("List of Live Accounts from MDE as on " & param3.Text.Replace("Last working day: ", ""), pColumnFont2))
                 pCell.Colspan = 5
                 pCell.HorizontalAlignment = PdfPCell.ALIGN_CENTER
@@ -868,14 +876,14 @@ Partial Public Class ReconciliationForm
 
                 strPhrase = ""
                 Try
-                    ' Same query as the Sanchay Post list, also without a man_ed filter.
-                    strPhrase = " select scheme_d,cast(acctno as varchar)++case cc_d when '' then '' else ' - '+cc_d end as acctno,balance_d from (select Acctno,CC_D,case when Scheme_D = 'SBD' then 'SB' else scheme_d end as scheme_d ,BO_D,Balance_D,UnpdInt_D,OpenDt_D,Name_D,Addrs_D,Pin_D,PAN_D,JC_D,Mode_D,Hold_D,Sign_D,NomNo_D,Status_D,Pledge_D,ChqBk_D,UnChq_D,Discont_D,Dflt_D,SIAc_D,Hist_D,AgentID_D,LinkAc_D,DLT_D,DupCert_D,TDS_D,NomCnt_D,StChq_D,ACTYPE_D,Minor_D,Man_ED from DP)  A "
+                    ' Same query as the Sanchay Post list, for the MDE rows (man_ed 'M').
+                    strPhrase = " select scheme_d,cast(acctno as varchar)++case cc_d when '' then '' else ' - '+cc_d end as acctno,balance_d from (select Acctno,CC_D,case when Scheme_D = 'SBD' then 'SB' else scheme_d end as scheme_d ,BO_D,Balance_D,UnpdInt_D,OpenDt_D,Name_D,Addrs_D,Pin_D,PAN_D,JC_D,Mode_D,Hold_D,Sign_D,NomNo_D,Status_D,Pledge_D,ChqBk_D,UnChq_D,Discont_D,Dflt_D,SIAc_D,Hist_D,AgentID_D,LinkAc_D,DLT_D,DupCert_D,TDS_D,NomCnt_D,StChq_D,ACTYPE_D,Minor_D,Man_ED from DP)  A where man_ed = 'M' "
                     strPhrase &= " union select 'RD LOAN',cast(acctno as varchar)++case cc_d when '' then '' else ' - '+cc_d end as acctno,unpdint_d from dp" & _
-                                 " where scheme_d='RD' and linkac_d is not null" & _
+                                 " where scheme_d='RD' and linkac_d is not null and man_ed = 'M'" & _
                                  " union" & _
                                  " select 'PPF LOAN',cast(acctno as varchar)++case cc_d" & _
                                  " when '' then '' else ' - '+cc_d end as acctno,unpdint_d" & _
-                                 " from dp where scheme_d='PPF' and linkac_d is not null order by scheme_d,acctno"
+                                 " from dp where scheme_d='PPF' and linkac_d is not null and man_ed = 'M' order by scheme_d,acctno"
                     Using rdrKyc As SqlClient.SqlDataReader = Churn.GetDr(strPhrase)
                         Dim srnKyc As Int64 = 1
                         Dim srnKyc2 As Int64 = 1

@@ -70,7 +70,7 @@ Partial Class ReconciliationForm
                             Case 6, 26
                                 ' Columns 6 and 26 are written as quoted dates in MM/dd/yyyy form,
                                 ' whatever the server's locale.
-                                sql &= "'" & Format(dr.Item(i), "MM/dd/yyyy") & "'"
+                                sql &= "'" & CDate(dr.Item(i)).ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture) & "'"
 
                             Case Else
                                 ' Every other column is written as it is, without quotes.
@@ -88,6 +88,7 @@ Partial Class ReconciliationForm
                 sql = ""
 
             Loop
+            dr.Close()
 
         End Using
 
@@ -117,6 +118,7 @@ Partial Class ReconciliationForm
                 sql = ""
 
             Loop
+            dr.Close()
 
         End Using
 
@@ -149,6 +151,7 @@ Partial Class ReconciliationForm
                 sql = ""
 
             Loop
+            dr.Close()
 
         End Using
 
@@ -204,7 +207,7 @@ Partial Class ReconciliationForm
         "select 'KVP',SLNO,RTRIM(PREFIX)+RTRIM(CAST(SUFFIX AS CHAR)),'M' from dcl.kvp_gardfile where remarks not like 'TRANSFFERED%'" & _
         " and remarks not like 'TRANSFERRED%' and remarks not like 'DISCHARGED%' and remarks not like 'CANCELLED' and status <> 'X' and  " & _
         " transdate <= '11/30/2011' and slno  in (select slno from dcl.kvp_binder" & _
-        " where remarks like 'Purchased%' or remarks like 'xfr-in%' or remarks like 'xfrd as security%' or remarks like 'unpledged%' or remarks like 'xfrdassecurity%' " & _
+        " where (remarks like 'Purchased%' or remarks like 'xfr-in%' or remarks like 'xfrd as security%' or remarks like 'unpledged%' or remarks like 'xfrdassecurity%') " & _
         " and transdate <= '11/30/2011')" & vbTab & "order by slno"
         ExecQry(sqlstr, "Live Accounts-M", "KVP", 10000)
 
@@ -212,7 +215,7 @@ Partial Class ReconciliationForm
        "select 'KVN',SLNO,RTRIM(PREFIX)+RTRIM(CAST(SUFFIX AS CHAR)),'M' from dcl.kvp_gardfile where remarks not like 'TRANSFFERED%'" & _
        " and remarks not like 'TRANSFERRED%' and remarks not like 'DISCHARGED%' and remarks not like 'CANCELLED' and status <> 'X' and" & _
        " transdate >= '11/18/2014' and slno  in (select slno from dcl.kvp_binder" & _
-       " where remarks like 'Purchased%' or remarks like 'xfr-in%' or remarks like 'xfrd as security%' or remarks like 'unpledged%' or remarks like 'xfrdassecurity%'" & _
+       " where (remarks like 'Purchased%' or remarks like 'xfr-in%' or remarks like 'xfrd as security%' or remarks like 'unpledged%' or remarks like 'xfrdassecurity%')" & _
        " and transdate >= '11/18/2014')" & vbTab & "order by slno"
         ExecQry(sqlstr, "Live Accounts-M", "KVN", 10000)
 

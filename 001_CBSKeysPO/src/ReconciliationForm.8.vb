@@ -611,7 +611,7 @@ Partial Public Class ReconciliationForm
         q = "select  Acctno , UnpdInt_D ,balance_i ,remarks    from  (select acctno, unpdint_d , balance_i,'E' as remarks from (select SP, (case when balance_i <= 0 then (case when balance_i = 0 then 0   else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'LARD' and Man_El ='E') a,"
         q += " (select acctno, unpdint_d from post.dbo.dp where Scheme_D = 'RD'and LinkAc_D is not null and man_ed ='E') b where b.acctno = a.sp  and a.balance_i <> b.UnpdInt_D  union  select acctno, unpdint_d , balance_i,'M' as remarks from (select SP, (case when balance_i <= 0 then (case when balance_i = 0 then 0  "
         q += " else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'LARD' and Man_El ='M') a, (select acctno, unpdint_d from post.dbo.dp where Scheme_D = 'RD'and LinkAc_D is not null and man_ed ='M') b where b.acctno = a.sp  and a.balance_i <> b.UnpdInt_D ) a "
-        q1 = "insert into post.dbo.Migration_Disc (R_Rule,Scheme,acctno,SP_Diff1,ele_man) select '28' as r_rule,* from (" & q & " ) a "
+        q1 = "insert into post.dbo.Migration_Disc (R_Rule,Scheme,acctno,SP_Diff1,IY_Diff1,ele_man) select '28' as r_rule,'RDL' as scheme,* from (" & q & " ) a "
         Call ExecQry(q1, "ImportDisc", "28", 0)
 
         '*** Differences in PPF Loan Balances ************************
@@ -625,7 +625,7 @@ Partial Public Class ReconciliationForm
         q = "  select  acctno, UnpdInt_D,balance_i ,remarks   from  (select acctno, unpdint_d , balance_i,'E' as remarks from (select SP, (case when balance_i <= 0 then (case when balance_i = 0 then 0   else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'LNPPF' and man_el = 'E') a,"
         q += "  (select acctno, unpdint_d from post.dbo.dp where Scheme_D = 'PPF'and LinkAc_D is not null and man_ed = 'E') b  where b.acctno = a.sp and a.balance_i <> b.UnpdInt_D   union  select acctno, unpdint_d , balance_i,'M' as remarks from (select SP, (case when balance_i <= 0 then (case when balance_i = 0 then 0  "
         q += "  else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'LNPPF' and man_el = 'M') a, (select acctno, unpdint_d from post.dbo.dp where Scheme_D = 'PPF'and LinkAc_D is not null and man_ed = 'M') b  where b.acctno = a.sp and a.balance_i <> b.UnpdInt_D  ) a  "
-        q1 = "insert into post.dbo.Migration_Disc (R_Rule,Scheme,acctno,SP_Diff1,ele_man) select '29' as r_rule,* from (" & q & " ) a "
+        q1 = "insert into post.dbo.Migration_Disc (R_Rule,Scheme,acctno,SP_Diff1,IY_Diff1,ele_man) select '29' as r_rule,'PPL' as scheme,* from (" & q & " ) a "
         Call ExecQry(q1, "ImportDisc", "29", 0)
 
         '*************************************************

@@ -536,7 +536,7 @@ Partial Public Class ReconciliationForm
               " nomno_i is  null)or nomno_d <>left(Nomno_i,len(nomno_d)) ) union" & _
               " select scheme_i as Scheme,sp as AcctNo,NomNo_D as SP_NomNumber,NomNo_I as Fin_NomNum, 'MDE' as remarks from " & _
               " (select scheme_d, acctno, cc_d, cast(nomno_d as varchar) as NomNo_D from dp where man_ed = 'M'  and NomNo_D is not null ) a, " & _
-              " (select scheme_i, SP, nomno_i from  iy where man_el = 'E' ) b where " & _
+              " (select scheme_i, SP, nomno_i from  iy where man_el = 'M' ) b where " & _
               " scheme_d=scheme_i  and cast(acctno as varchar)+isnull(cc_d,'')=sp and ((NomNo_d is not null and " & _
               " nomno_i is  null) or nomno_d <>left(Nomno_i,len(nomno_d)) ) ) a  " & _
               " order by scheme,acctno,remarks "
@@ -555,7 +555,7 @@ Partial Public Class ReconciliationForm
               " nomno_i is  null)or nomno_d <>left(Nomno_i,len(nomno_d)) ) union" & _
               " select scheme_i as Scheme,sp as AcctNo,NomNo_D as SP_NomNumber,NomNo_I as Fin_NomNum, 'M' as remarks from " & _
               " (select scheme_d, acctno, cc_d, cast(nomno_d as varchar) as NomNo_D from dp where man_ed = 'M'  and NomNo_D is not null ) a, " & _
-              " (select scheme_i, SP, nomno_i from  iy where man_el = 'E' ) b where " & _
+              " (select scheme_i, SP, nomno_i from  iy where man_el = 'M' ) b where " & _
               " scheme_d=scheme_i  and cast(acctno as varchar)+isnull(cc_d,'')=sp and ((NomNo_d is not null and " & _
               " nomno_i is  null) or nomno_d <>left(Nomno_i,len(nomno_d)) ) ) a   "
         str = "insert into dbo.Migration_Disc (R_Rule,Scheme,acctno,SP_Diff1,IY_Diff1,ele_man) " & _
@@ -564,7 +564,7 @@ Partial Public Class ReconciliationForm
 
         'Nomination Count
         str = " select scheme, acctno, sp_nomnumber, fin_nomnum, remarks from  (select scheme_i as Scheme,sp as AcctNo,Nomcnt_D as SP_NomNumber,Nomcnt_I as Fin_NomNum, 'Sanchaypost' as remarks from  (select scheme_d, acctno, cc_d, cast(Nomcnt_d as varchar) as Nomcnt_D from dp where man_ed = 'E'  and Nomcnt_D is not null ) a,  (select scheme_i, SP, Nomcnt_i from  iy where man_el = 'E' ) b where "
-        str += " scheme_d=scheme_i   and Nomcnt_D > 0  and cast(acctno as varchar)+isnull(cc_d,'')=sp and ((Nomcnt_d is not null and  Nomcnt_i is  null)or Nomcnt_d <>left(Nomcnt_i,len(Nomcnt_d)) ) union select scheme_i as Scheme,sp as AcctNo,Nomcnt_D as SP_NomNumber,Nomcnt_I as Fin_NomNum, 'MDE' as remarks from  (select scheme_d, acctno, cc_d, cast(Nomcnt_d as varchar) as Nomcnt_D from dp where man_ed = 'M'  and Nomcnt_D is not null ) a,  (select scheme_i, SP, Nomcnt_i from  iy where man_el = 'E' ) b where "
+        str += " scheme_d=scheme_i   and Nomcnt_D > 0  and cast(acctno as varchar)+isnull(cc_d,'')=sp and ((Nomcnt_d is not null and  Nomcnt_i is  null)or Nomcnt_d <>left(Nomcnt_i,len(Nomcnt_d)) ) union select scheme_i as Scheme,sp as AcctNo,Nomcnt_D as SP_NomNumber,Nomcnt_I as Fin_NomNum, 'MDE' as remarks from  (select scheme_d, acctno, cc_d, cast(Nomcnt_d as varchar) as Nomcnt_D from dp where man_ed = 'M'  and Nomcnt_D is not null ) a,  (select scheme_i, SP, Nomcnt_i from  iy where man_el = 'M' ) b where "
         str += " scheme_d=scheme_i   and Nomcnt_D > 0  and cast(acctno as varchar)+isnull(cc_d,'')=sp and ((Nomcnt_d is not null and  Nomcnt_i is  null) or Nomcnt_d <>left(Nomcnt_i,len(Nomcnt_d)) ) ) a   order by scheme,acctno,remarks "
         ' Counts are compared the same prefix way. A dp count of 1 against an iy count of 12
         ' counts as equal, because left('12',1) is '1'. Only dp counts above zero are checked; the
@@ -818,7 +818,7 @@ Partial Public Class ReconciliationForm
 
         ' The scheme is the fixed 'RDL', placed ahead of the inner columns, so the inner select
         ' begins at acctno.
-        str = "insert into dbo.Migration_Disc (R_Rule,Scheme,acctno,SP_Diff1,ele_man,iy_diff1) " & _
+        str = "insert into dbo.Migration_Disc (R_Rule,Scheme,acctno,SP_Diff1,iy_diff1,ele_man) " & _
        "select '28' as r_rule, 'RDL' as scheme, * from (" & str & " ) a "
 
 
@@ -827,20 +827,20 @@ Partial Public Class ReconciliationForm
 
         ' PPF loan rows are compared against the same absolute loan balance. The insert below
         ' fixes the scheme as 'PPL'.
-        str = " select  acctno, UnpdInt_D,balance_i ,remarks   from  (select acctno, unpdint_d , balance_i,'Sanchaypost' as remarks from (select SP, (case when balance_i <= 0 then (case when balance_i = 0 then 0   else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'LARD' and Man_El = 'E' and product is not null) a,"
+        str = " select  acctno, UnpdInt_D,balance_i ,remarks   from  (select acctno, unpdint_d , balance_i,'Sanchaypost' as remarks from (select SP, (case when balance_i <= 0 then (case when balance_i = 0 then 0   else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'LNPPF' and Man_El = 'E' and product is not null) a,"
         str += " (select acctno, unpdint_d from dbo.DP where Scheme_D = 'PPF'and LinkAc_D is not null and man_ed = 'E' and name_d is not null and name_d is not null) b  where b.acctno = a.sp and a.balance_i <> b.UnpdInt_D   union  select acctno, unpdint_d , balance_i,'MDE' as remarks from (select SP, (case when balance_i <= 0 then (case when balance_i = 0 then 0  "
-        str += " else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'PPL' and Man_El = 'M' and product is not null and product is not null) a, (select acctno, unpdint_d from dbo.DP where Scheme_D = 'PPF'and LinkAc_D is not null and man_ed = 'M' and name_d is not null) b  where b.acctno = a.sp and a.balance_i <> b.UnpdInt_D  ) a  order by acctno, remarks"
+        str += " else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'LNPPF' and Man_El = 'M' and product is not null and product is not null) a, (select acctno, unpdint_d from dbo.DP where Scheme_D = 'PPF'and LinkAc_D is not null and man_ed = 'M' and name_d is not null) b  where b.acctno = a.sp and a.balance_i <> b.UnpdInt_D  ) a  order by acctno, remarks"
 
         dr = Churn.GetDr(str)
         cr.WriteCSV(dr, IO.FileMode.Append, "PPL Balance Difference", fn)
 
 
-        str = "  select  acctno, UnpdInt_D,balance_i ,remarks   from  (select acctno, unpdint_d , balance_i,'E' as remarks from (select SP, (case when balance_i <= 0 then (case when balance_i = 0 then 0   else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'LARD' and Man_El = 'E' and product is not null) a,"
+        str = "  select  acctno, UnpdInt_D,balance_i ,remarks   from  (select acctno, unpdint_d , balance_i,'E' as remarks from (select SP, (case when balance_i <= 0 then (case when balance_i = 0 then 0   else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'LNPPF' and Man_El = 'E' and product is not null) a,"
         str += "  (select acctno, unpdint_d from dbo.DP where Scheme_D = 'PPF'and LinkAc_D is not null and man_ed = 'E' and name_d is not null and name_d is not null) b  where b.acctno = a.sp and a.balance_i <> b.UnpdInt_D   union  select acctno, unpdint_d , balance_i,'M' as remarks from (select SP, (case when balance_i <= 0 then (case when balance_i = 0 then 0  "
-        str += "  else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'PPL' and Man_El = 'M' and product is not null and product is not null) a, (select acctno, unpdint_d from dbo.DP where Scheme_D = 'PPF'and LinkAc_D is not null and man_ed = 'M' and name_d is not null) b  where b.acctno = a.sp and a.balance_i <> b.UnpdInt_D  ) a  "
+        str += "  else Balance_I * -1 end) else Balance_I end)  as balance_i  from post.dbo.iy where Product = 'LNPPF' and Man_El = 'M' and product is not null and product is not null) a, (select acctno, unpdint_d from dbo.DP where Scheme_D = 'PPF'and LinkAc_D is not null and man_ed = 'M' and name_d is not null) b  where b.acctno = a.sp and a.balance_i <> b.UnpdInt_D  ) a  "
 
 
-        str = "insert into dbo.Migration_Disc (R_Rule,Scheme,acctno,SP_Diff1,ele_man,iy_diff1) " & _
+        str = "insert into dbo.Migration_Disc (R_Rule,Scheme,acctno,SP_Diff1,iy_diff1,ele_man) " & _
         "select '29' as r_rule, 'PPL' as scheme, * from(" & str & " ) a "
         Churn.ExecQry(str, "ImportDisc", "29", 0)
 

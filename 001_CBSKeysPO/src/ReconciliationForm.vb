@@ -136,6 +136,13 @@ Partial Public Class ReconciliationForm
                     If Not k Is Nothing Then k.Dispose()
                 End Try
                 pg.CloseWaitScreen()
+                ' A file that is no load report is not imported and nothing is compared, as when
+                ' the dialog is cancelled.
+                If i = 0 Then
+                    MsgBox("The file chosen is not a load report", MsgBoxStyle.Critical, "CBS Migration Keys - DMCC ")
+                    _compareEnabled = "Y"
+                    Exit Sub
+                End If
                 ' The 35-field layout has 35 varchar columns in file order, including cif_ID but
                 ' not sol_id.
                 If i = 35 Then
@@ -340,7 +347,7 @@ Partial Public Class ReconciliationForm
                     ' never run on a partial import.
                     Churn.WriteLog("Skipped Records:" & li)
                     Me.Cursor = Cursors.Default
-                    MsgBox("Imported " & ILRcount & " records." & vbCrLf & _
+                    MsgBox("Imported " & ILRTcount - li & " records." & vbCrLf & _
                     "Skipped " & li & " records. Kindly see the errorlog file for more information...", MsgBoxStyle.Exclamation, "CBS Migration Keys - DMCC ")
                     End
                 End If

@@ -42,6 +42,50 @@ Public Class CtrlTests
                 Assert.StartsWith("%PDF", text)
                 Assert.Contains("/Encrypt", text)
             Next
+            ' Each summary table once; each list holds only the accounts of its own pass.
+            Dim summaryPdf As String = PdfText(Directory.GetFiles(run.Dir, "Sample HO_4_4_1_*.pdf").Single)
+            Assert.Equal(1, Regex.Matches(summaryPdf, "Additional Information - 2").Count)
+            Dim lists As String() = PdfText(Directory.GetFiles(run.Dir, "Sample HO_LiveAccounts_*.pdf").Single).Split({"List of Live Accounts from MDE"}, StringSplitOptions.None)
+            Assert.Matches("\b1001\b", lists(0))
+            Assert.DoesNotMatch("\b1201\b", lists(0))
+            Assert.Matches("\b1201\b", lists(1))
+            Assert.DoesNotMatch("\b1001\b", lists(1))
+        End Using
+    End Sub
+
+    ' The text of a PDF the program wrote, read with pdftotext.
+    Private Shared Function PdfText(ByVal f As String) As String
+        Using p As Process = Process.Start(New ProcessStartInfo("pdftotext", """" & f & """ -") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Return p.StandardOutput.ReadToEnd
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub CertificatesWithSeveralGardfileRowsGetTheirBalanceAndOnlyTheirOwnUid()
+        ' A certificate bought and then pledged has two gardfile rows, in both passes; the UID
+        ' rows of the SB scheme share the certificates' serial numbers.
+        Db.LoadSample("INSERT INTO dcl.kvp_gardfile VALUES ('6001','12AB',345679,'PURCHASED','A','05/05/2010','05/05/2010',NULL,500)",
+                      "INSERT INTO dcl.UIDAI VALUES ('6001','999988887777','SB','PO001'),('6002','999988886666','SB','PO001')")
+        Db.Exec("MDE", "CREATE TABLE dcl.nscix_binder (slno varchar(10), remarks varchar(30), transdate datetime, NAME1 varchar(50), NSCTYPE char(1), minor char(1))")
+        Db.Exec("MDE", "INSERT INTO dcl.kvp_binder VALUES ('6201','Purchased','05/05/2010','M KVP HOLDER','S','N') " &
+                "INSERT INTO dcl.nsc_binder VALUES ('7201','Purchased','05/05/2010','M NSC HOLDER','S','N') " &
+                "INSERT INTO dcl.nscix_binder VALUES ('7601','Purchased','05/05/2010','M NSC IX HOLDER','S','N') " &
+                "INSERT INTO dcl.kvp_gardfile VALUES ('6201','16EF',100200,'PURCHASED','A','05/05/2010','05/05/2010',NULL,1000),('6201','16EF',100200,'PLEDGED','A','05/05/2010','05/05/2010',NULL,1000) " &
+                "INSERT INTO dcl.nsc_gardfile VALUES ('7201','8NS',777888,'PURCHASED','A','05/05/2010','05/05/2010',NULL,1000),('7201','8NS',777888,'PLEDGED','A','05/05/2010','05/05/2010',NULL,1000) " &
+                "INSERT INTO dcl.nscix_gardfile VALUES ('7601','9NS',555666,'PURCHASED','A','05/05/2010','05/05/2010',NULL,1000),('7601','9NS',555666,'PLEDGED','A','05/05/2010','05/05/2010',NULL,1000)")
+        Using run As New ProgramRun
+            run.Login()
+            run.ClickCtrl()
+            Assert.Equal("CBS Migration Keys", run.NextWindow())
+            run.Answer("Return")
+            Assert.Equal("", run.ExecLog)
+            Dim dp As List(Of String) = Db.Rows("select scheme_d, acctno, cc_d, balance_d, jc_d, man_ed from dp where scheme_d in ('KVP','KVN','NS8','NS9')")
+            Assert.Contains("KVP|6001|12AB345679|500.0000||E", dp)
+            Assert.Contains("KVN|6002|14CD111222|5000.0000||E", dp)
+            Assert.Contains("KVP|6201|16EF100200|1000.0000||M", dp)
+            Assert.Contains("NS8|7201|8NS777888|1000.0000||M", dp)
+            Assert.Contains("NS9|7601|9NS555666|1000.0000||M", dp)
+            Assert.NotNull(run.FileEnding(".dmcc"))
         End Using
     End Sub
 

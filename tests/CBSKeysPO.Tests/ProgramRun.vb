@@ -17,7 +17,6 @@ Public Class ProgramRun
         Dir = Path.Combine(Path.GetTempPath(), "cbskeys-" & Guid.NewGuid.ToString("N"))
         Directory.CreateDirectory(Dir)
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CBSKeysPO.exe")
-        File.Copy(Path.Combine(Path.GetDirectoryName(exe), "2008_2.jpg"), Path.Combine(Dir, "2008_2.jpg"))
         Proc = Process.Start(New ProcessStartInfo("mono", """" & exe & """") With {.WorkingDirectory = Dir, .UseShellExecute = False})
         mainWindow = WaitWindow("CBS Migration Keys - PO", 60)
         Assert.NotNull(mainWindow)

@@ -58,16 +58,44 @@ Public Class ReconTests
         End Using
     End Sub
 
+    ' The loan rows of the discontinue file differ from the loans in DP (2500 and 2000), in both
+    ' comparisons.
+    Private Const loanRows As String = "select r_rule, scheme, acctno, iy_diff1, ele_man from migration_disc where r_rule in ('28','29') order by r_rule"
+
     <Fact>
     Public Sub KeepingADiscontinueFileRunsTheAlternateComparison()
         Db.LoadSample()
+        ' A nominee of the manual account 1201, which the load report has not.
+        Db.Exec("MDE", "INSERT INTO dcl.nomineeinfo VALUES ('1201',3,'SB','R')")
         Using run As New ProgramRun
             Assert.Equal({"CBS Migration Keys - DMCC"}, Reconcile(run, "disc35.txt").ToArray)
+            Assert.Equal({"28|RDL|2001|2400|E", "29|PPL|5001|1500|E"}, Db.Rows(loanRows).ToArray)
             ' "Already Load Discontinue File is available ...": No keeps it.
             Assert.Equal({"CBS Migration Keys - DMCC"}, Again(run, "load35.txt", "Tab space").ToArray)
             Assert.Equal("", run.ExecLog)
             ' Scheme codes of that path come from the FAC suffix (0155 is C1).
             Assert.Equal({"C1|1101", "SB|1999"}, Db.Rows("select scheme_i, sp from iy where sp in ('1101','1999') order by sp").ToArray)
+            Assert.Equal({"28|RDL|2001|2400|E", "29|PPL|5001|1500|E"}, Db.Rows(loanRows).ToArray)
+            ' Manual accounts are compared with the manual rows of the load report.
+            Assert.Equal({"1201"}, Db.Rows("select acctno from migration_disc where r_rule = '14' and ele_man = 'M'").ToArray)
+            Dim csv As String() = File.ReadAllLines(Path.Combine(run.Dir, "DMCC_Recon_2_9_09012015.csv"))
+            For Each section As String In {"PPL Balance Difference|5001", "Nomination Regn.|1201", "Nomination Count|1201"}
+                Dim parts As String() = section.Split("|"c)
+                Dim rows = csv.SkipWhile(Function(l) l <> "---------" & parts(0) & "-------------").TakeWhile(Function(l) l <> "")
+                Assert.Contains(rows, Function(l) l.Contains("|" & parts(1) & "|"))
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFileThatIsNoLoadReportIsNotImported()
+        Db.LoadSample()
+        Using run As New ProgramRun
+            Dim other As String = Path.Combine(run.Dir, "other.txt")
+            File.WriteAllText(other, "ACCOUNT~BALANCE" & vbLf & "1001~10" & vbLf)
+            Assert.Equal({"CBS Migration Keys - DMCC", "CBS Migration Keys - ZENVEREN"}, Reconcile(run, other).ToArray)
+            Assert.Equal("", run.ExecLog)
+            Assert.Null(run.FileEnding("DMCC_Recon_2_9_09012015.csv"))
         End Using
     End Sub
 
