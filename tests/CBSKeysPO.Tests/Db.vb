@@ -24,7 +24,7 @@ Public Module Db
 
     ''' <summary>Loads the sample data and the program's own tables afresh, then runs extra T-SQL.</summary>
     Public Sub LoadSample(ByVal ParamArray extra() As String)
-        Dim files As New List(Of String) From {Path.Combine(Root, "tests/data/sample.sql"), Path.Combine(Root, "001_CBSKeysPO/src/Migration.sql")}
+        Dim files As New List(Of String) From {Path.Combine(Root, "tests/data/sample.sql"), Path.Combine(Root, "src/CBSKeysPO/Migration.sql")}
         Using p As Process = Process.Start(New ProcessStartInfo("bash", """" & Path.Combine(Root, "stubs/sqlserver/start.sh") & """ load " & String.Join(" ", files.Select(Function(f) """" & f & """"))) With {.UseShellExecute = False})
             p.WaitForExit()
             Assert.Equal(0, p.ExitCode)
