@@ -2,7 +2,7 @@ Partial Public Class ReconciliationForm
     Inherits System.Windows.Forms.Form
 
     Dim _useAltCompare As String
-    Dim _compareEnabled As String
+    Dim _skipCompare As String
 
     Private Sub btnComp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
@@ -47,7 +47,7 @@ Partial Public Class ReconciliationForm
 
         ' The comparison runs only when this flag is not "Y"; both flags are reset at the end, so
         ' the next click starts from the defaults.
-        If _compareEnabled <> "Y" Then
+        If _skipCompare <> "Y" Then
 
             If _useAltCompare = "Y" Then
                 Call CompareRecon1()
@@ -63,7 +63,7 @@ Partial Public Class ReconciliationForm
             MsgBox("This tool will support only sql 2008 server . Hence report will not be generated . Retry", MsgBoxStyle.Critical, "CBS Migration Keys - ZENVEREN ")
         End If
         Me.Cursor = Cursors.Default
-        _compareEnabled = ""
+        _skipCompare = ""
         _useAltCompare = ""
     End Sub
 

@@ -20,7 +20,7 @@ Partial Public Class ReconciliationForm
         Dim ILRcount As Integer = 0
         Dim ILRTcount As Integer = 0
         Dim txt As String
-        _compareEnabled = ""
+        _skipCompare = ""
         ' Stops before any table work if post.dbo.DP is missing. The DP rows are what the report
         ' is reconciled against.
         If (Churn.FetchValue("SELECT count(*) FROM sysobjects WHERE id = OBJECT_ID(N'post.[dbo].[DP]') AND type in (N'U')") = 0) Then
@@ -74,14 +74,14 @@ Partial Public Class ReconciliationForm
                 If res = MsgBoxResult.Yes Then
                     Churn.ExecQry("truncate table  post.dbo.iy", "ReconTable", "(2)", 0)
                     _useAltCompare = ""
-                    _compareEnabled = ""
+                    _skipCompare = ""
                 Else
                     _useAltCompare = "Y"
                 End If
             Else
-                ' Comparison is enabled only when IY holds no discontinue rows. This includes the
-                ' case where IY was just truncated above.
-                _compareEnabled = "Y"
+                ' IY holds no discontinue rows, including when it was just truncated above, so the
+                ' new file is checked for them below. A completed import clears the flag again.
+                _skipCompare = "Y"
             End If
         End If
         pg = New pgWheel
@@ -92,14 +92,11 @@ Partial Public Class ReconciliationForm
         ' application after the message.
         If Len(ofD.FileName) < 100 Then
             ' An empty file name means the dialog was cancelled. Nothing is imported, and
-            ' _compareEnabled is set to "Y".
+            ' _skipCompare is set to "Y".
             If ofD.FileName <> "" Then
                 Dim li As Integer = 0
                 Dim s As String
                 Dim x As Array
-                Dim y As ArrayList = New ArrayList
-                Dim a As Boolean = True
-                Dim d As String = ""
                 Dim i As Integer
 
                 ' Only the header line is read here. The rows themselves are read by SQL Server
@@ -116,8 +113,7 @@ Partial Public Class ReconciliationForm
                             ' The bulk-loaded data rows keep them.
                             s = s.Replace("'", "")
                             s = s.Replace("~NA~", "~~")
-                            x = s.Split(CChar("~"))
-                            d = "insert into iy values ('"
+                            x = s.Split("~"c)
 
                             ' i is set only when the first field is SP_ACCOUNT_NUMBER (any case)
                             ' and the header has 34, 35 or 36 fields. Otherwise i stays 0 and no
@@ -140,7 +136,7 @@ Partial Public Class ReconciliationForm
                 ' the dialog is cancelled.
                 If i = 0 Then
                     MsgBox("The file chosen is not a load report", MsgBoxStyle.Critical, "CBS Migration Keys - DMCC ")
-                    _compareEnabled = "Y"
+                    _skipCompare = "Y"
                     Exit Sub
                 End If
                 ' The 35-field layout has 35 varchar columns in file order, including cif_ID but
@@ -196,7 +192,7 @@ Partial Public Class ReconciliationForm
                     Churn.ExecQry(s, "ImportRecon", "BulkInsert1", 0)
                     ' Only a warning: rows with an empty FAC but a name are reported, and the
                     ' import carries on.
-                    If _compareEnabled = "Y" Then
+                    If _skipCompare = "Y" Then
                         If (Churn.FetchValue("select count(*) from post.dbo.iytemp where (fac is null and name_i is not null)") > 0) Then
                             MsgBox("Already Load Discontinue File is available. Hence T-recon comparison cannot be done....", MsgBoxStyle.Critical, "CBS Migration Keys - DMCC ")
                         End If
@@ -252,7 +248,7 @@ Partial Public Class ReconciliationForm
                    "; SET @stmt = 'bulk insert iytemp from ''" & ofD.FileName.Replace("'", "''''") & "'' with " & _
                     "	(fieldterminator = ''~'',firstrow = 2,ROWTERMINATOR='''+char(10)+''')' exec sp_executesql @stmt;"
                     Churn.ExecQry(s, "ImportRecon", "BulkInsert2", 0)
-                    If _compareEnabled = "Y" Then
+                    If _skipCompare = "Y" Then
                         If (Churn.FetchValue("select count(*) from post.dbo.iytemp where (fac is null and name_i is not null)") > 0) Then
                             MsgBox("Already Load Discontinue File is available. Hence T-recon comparison cannot be done....", MsgBoxStyle.Critical, "CBS Migration Keys - DMCC ")
                         End If
@@ -310,7 +306,7 @@ Partial Public Class ReconciliationForm
                    "; SET @stmt = 'bulk insert post.dbo.iytemp from ''" & ofD.FileName.Replace("'", "''''") & "'' with " & _
                     "	(fieldterminator = ''~'',firstrow = 2,ROWTERMINATOR='''+char(10)+''')' exec sp_executesql @stmt;"
                     Churn.ExecQry(s, "ImportRecon", "BulkInsert1", 0)
-                    If _compareEnabled = "Y" Then
+                    If _skipCompare = "Y" Then
                         If (Churn.FetchValue("select count(*) from post.dbo.iytemp where (fac is null and name_i is not null)") > 0) Then
                             MsgBox("Already Load Discontinue File is available. Hence T-recon comparison cannot be done....", MsgBoxStyle.Critical, "CBS Migration Keys - DMCC ")
                         End If
@@ -323,7 +319,7 @@ Partial Public Class ReconciliationForm
                     Churn.ExecQry(s, "ImportRecon", "iyimport1", 0)
 
                 End If
-                _compareEnabled = ""
+                _skipCompare = ""
                 ' When discontinue rows were kept, only the named rows are counted, since those
                 ' are the ones this import added. Otherwise every IY row is counted.
                 If _useAltCompare = "Y" Then
@@ -435,9 +431,9 @@ Partial Public Class ReconciliationForm
 
                 ' The next step is enabled only after a complete import with no skipped rows.
                 btnCtrl.Enabled = True
-                _compareEnabled = ""
+                _skipCompare = ""
             Else
-                _compareEnabled = "Y"
+                _skipCompare = "Y"
             End If
         Else
             MsgBox("File path size should not be more than 100 characters. Hence exists ", MsgBoxStyle.Critical, "CBS Migration Keys - DMCC ")
