@@ -29,7 +29,7 @@ Partial Public Class ReconciliationForm
             ' document is open. The user password is Nothing, so the file opens without a prompt
             ' and the byte string acts as the owner password guarding the permission flags. False
             ' selects 40-bit rather than 128-bit keys.
-            wrLiveSummary.SetEncryption(Nothing, encoding1.GetBytes("12345678"), 2052, False)
+            wrLiveSummary.SetEncryption(Nothing, encoding1.GetBytes("12345678"), PdfWriter.ALLOW_PRINTING, False)
 
             .Open()
             .AddAuthor("Records Office")
@@ -99,7 +99,6 @@ Partial Public Class ReconciliationForm
             Dim logo As Image = Image.GetInstance(Path.Combine(Application.StartupPath, "2008_2.jpg"))
             logo.ScaleToFit(43, 23)
 
-            pCell1 = New PdfPCell()
             pCell1 = New PdfPCell(logo)
             pCell1.HorizontalAlignment = Element.ALIGN_RIGHT
             pCell1.Border = Rectangle.NO_BORDER
@@ -154,7 +153,7 @@ Partial Public Class ReconciliationForm
                     ' Serial numbers are Int16, one per scheme row. Totals use Int64 and Double,
                     ' so large counts and balances are not held to that range.
                     Dim srnE As Int16 = 1
-                    Dim tliv1, tliv2, tliv3 As Int64
+                    Dim tliv1, tliv2 As Int64
                     Dim amt1, amt2 As Double
                     While rdrAclE.Read
                         aclTable1.AddCell(New PdfPCell(New Phrase(srnE.ToString, pColumnFont)))
@@ -246,8 +245,7 @@ Partial Public Class ReconciliationForm
                 aclTable1 = New PdfPTable(6)
                 aclTable1.TotalWidth = 450
                 aclTable1.LockedWidth = True
-                Dim aclWidths11() As Single = {0.8, 1.3, 1.8, 1.6, 3, 2.4}
-                aclTable1.SetWidths(aclWidths11)
+                aclTable1.SetWidths(aclWidths1)
                 aclTable1.SpacingBefore = 5
                 aclTable1.SpacingAfter = 10
                 aclTable1.HorizontalAlignment = PdfPCell.ALIGN_MIDDLE
@@ -284,7 +282,7 @@ Partial Public Class ReconciliationForm
                     Using rdrAcl1 = Churn.GetDr(strPhrase)
 
                         Dim srn1 As Int16 = 1
-                        Dim tliv1, tliv2, tliv3 As Int64
+                        Dim tliv1, tliv2 As Int64
                         Dim amt1, amt2 As Double
                         While rdrAcl1.Read
                             aclTable1.AddCell(New PdfPCell(New Phrase(srn1.ToString, pColumnFont)))
@@ -365,8 +363,7 @@ Partial Public Class ReconciliationForm
                 aclTable1 = New PdfPTable(6)
                 aclTable1.TotalWidth = 450
                 aclTable1.LockedWidth = True
-                Dim aclWidths111() As Single = {0.8, 1.3, 1.8, 1.6, 3, 2.4}
-                aclTable1.SetWidths(aclWidths11)
+                aclTable1.SetWidths(aclWidths1)
                 aclTable1.SpacingBefore = 5
                 aclTable1.SpacingAfter = 10
                 aclTable1.HorizontalAlignment = PdfPCell.ALIGN_MIDDLE
@@ -411,7 +408,7 @@ Partial Public Class ReconciliationForm
                     Using rdrAcl As SqlClient.SqlDataReader = Churn.GetDr(strPhrase)
 
                         Dim srn As Int16 = 1
-                        Dim tliv1, tliv2, tliv3 As Int64
+                        Dim tliv1, tliv2 As Int64
                         Dim amt1, amt2 As Double
 
                         While rdrAcl.Read
@@ -524,8 +521,6 @@ Partial Public Class ReconciliationForm
                 Dim srn9 As Int16 = 1
 
 
-                strPhrase = ""
-
                 ' The joint column adds 1 for every hold_d other than 1, null included, while the
                 ' holders column sums hold_d. Sign counts non-null sign_d. The re-nomination
                 ' column counts nomno_d that is neither null nor 0.
@@ -628,7 +623,6 @@ Partial Public Class ReconciliationForm
                 ' The serial numbering restarts for the second information table.
                 srn9 = 1
 
-                strPhrase = ""
                 strPhrase = "select scheme_d,isnull(count(acctno),0) from dp where scheme_d in ('KVN','KVP','NS8','NS9') group by scheme_d order by scheme_d"
                 ' Adds one per DP row of KVN, KVP, NS8 and NS9, that is one per certificate, to
                 ' LiveTotalAccounts.
@@ -651,7 +645,7 @@ Partial Public Class ReconciliationForm
                 srn9 += 1
 
 
-                strPhrase = (Churn.CombineDr("select actype,COUNT(acctno) from dcl.indexreg where actype in ('NS','NJ','H1','H2') group by actype "))
+                strPhrase = Churn.CombineDr("select actype,COUNT(acctno) from dcl.indexreg where actype in ('NS','NJ','H1','H2') group by actype ")
 
                 aclTable3.AddCell(New PdfPCell(New Phrase(srn9.ToString, pColumnFont)))
                 aclTable3.AddCell(New PdfPCell(New Phrase("No. of Nrega Accounts", pColumnFont)))
@@ -846,7 +840,6 @@ Partial Public Class ReconciliationForm
                 ptable1.AddCell(pCell1)
                 logo.ScaleToFit(43, 23)
 
-                pCell1 = New PdfPCell()
                 pCell1 = New PdfPCell(logo)
                 pCell1.HorizontalAlignment = Element.ALIGN_RIGHT
                 pCell1.Border = Rectangle.NO_BORDER

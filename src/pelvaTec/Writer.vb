@@ -88,10 +88,10 @@ Public Class Writer
     End Sub
 
     Public Sub insertCom(ByVal comment As String, ByVal fname As String)
-        Using kstr As New StreamWriter(File.Open(fname, FileMode.Append))
-            kstr.WriteLine("")
-            kstr.WriteLine(comment)
-            kstr.WriteLine("")
+        Using ksw As New StreamWriter(File.Open(fname, FileMode.Append))
+            ksw.WriteLine("")
+            ksw.WriteLine(comment)
+            ksw.WriteLine("")
         End Using
     End Sub
 End Class
