@@ -44,13 +44,13 @@ Partial Public Class ReconciliationForm
         Dim con2 As SqlConnection
         con2 = Nothing
         Dim sql As String
-        Dim post_flag As Integer = 0
+        Dim mde_flag As Integer = 0
         Try
             con2 = New SqlConnection(cnVals)
             sql = "SELECT COUNT (*) FROM sys.sysdatabases where name='mde'"
             con2.Open()
             Dim cmd As New SqlCommand(sql, con2)
-            post_flag = CInt(cmd.ExecuteScalar())
+            mde_flag = CInt(cmd.ExecuteScalar())
         Catch ex As Exception
             ' End terminates the whole application, not just this handler.
             MsgBox(ex.Message, MsgBoxStyle.Critical, "CBS Migration Keys")
@@ -61,7 +61,7 @@ Partial Public Class ReconciliationForm
         End Try
 
         ' The manual lists are built only when an MDE database exists.
-        If post_flag > 0 Then
+        If mde_flag > 0 Then
             cnVals = "Data Source=" + ServerTextBox.Text + ";Initial Catalog=MDE;User ID=sa;Password=" + PasswordTextBox.Text
             ' ConnectionString may only be changed while the connection is closed, which the
             ' Finally above ensures.
