@@ -2,11 +2,9 @@ Imports System.IO
 Imports System.Data.SqlClient
 Imports System.Data.OleDb
 Public Class Writer
-    Const connstring As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=d:\Test.xls;Extended Properties=""Excel 8.0;HDR=YES;"""
 
     Public Sub WriteExcel(ByVal kdr As System.Data.SqlClient.SqlDataReader)
-        ' This local string shadows the class constant. HDR=No makes the sheet columns take the
-        ' default names F1, F2 and F3 used in the insert.
+        ' HDR=No makes the sheet columns take the default names F1, F2 and F3 used in the insert.
         Dim connstring As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=d:\test.xls;Extended Properties=""Excel 8.0;HDR=No;"""
         Try
             Using excelcon As New OleDbConnection(connstring)
